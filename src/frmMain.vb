@@ -138,12 +138,12 @@ Partial Public Class frmMain
 	'項目レコードが入ったxmlファイルへの書き込み
 	Private Sub SaveItemData()
 		Dim itemCount As Integer = chkListSched.Items.Count
-		' With no entries nothing is written, so a file already saved for this day stays as it
-		' was.
+		Dim filename As String = MakeItemFilename()
+		' With no entries nothing is written, and a file saved for this day before is deleted.
 		If itemCount < 1 Then
+			File.Delete(filename)
 			Return
 		End If
-		Dim filename As String = MakeItemFilename()
 
 		Dim xmlw As XmlTextWriter = Nothing
 		Try

@@ -202,4 +202,22 @@ Public Class JobTests
                 Next
             End Sub)
     End Sub
+
+    <Fact>
+    Sub DeletingEveryEntryOfASavedDayLeavesItEmpty()
+        Dim folder = Run(Sub(f)
+                             AddEntry(f, "9", "5", "Meeting")
+                             f.btnExit.PerformClick()
+                         End Sub)
+        Run(Sub(f)
+                f.chkListSched.SelectedIndex = 0
+                Answer(Sub(m) m.DialogResult = DialogResult.OK)
+                f.btnDelItem.PerformClick()
+                f.CalendarCtrl.SetDate(Tomorrow)
+                f.CalendarCtrl.SetDate(Today)
+                Assert.Empty(Entries(f))
+            End Sub, folder)
+        Assert.False(File.Exists(DayFile(folder, Today)))
+        Assert.False(File.Exists(DayFile(folder, Tomorrow)))
+    End Sub
 End Class
