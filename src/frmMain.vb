@@ -159,7 +159,9 @@ Partial Public Class frmMain
 			xmlw.WriteEndElement()
 			xmlw.WriteEndDocument()
 		Finally
-			xmlw.Close()
+			If Not (xmlw Is Nothing) Then
+				xmlw.Close()
+			End If
 		End Try
 	End Sub
 
