@@ -22,8 +22,7 @@ Partial Public Class frmMain
 	Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		txtItem.Text = ""
 		curItemDate = CalendarCtrl.SelectionStart.Date
-		Dim dt As DateTime = New DateTime()
-		dt = DateTime.Now()
+		Dim dt As DateTime = DateTime.Now()
 		curItemHour = dt.Hour
 		curItemMin = dt.Minute
 
@@ -69,8 +68,7 @@ Partial Public Class frmMain
 
 	'項目追加
 	Private Sub btnAddItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddItem.Click
-		Dim dt As DateTime = New DateTime()
-		dt = DateTime.Now()
+		Dim dt As DateTime = DateTime.Now()
 		Dim itemdlg As frmItem = New frmItem(curItemDate, dt.Hour, dt.Minute, "")
 
 		If itemdlg.ShowDialog(Me) = DialogResult.OK Then
@@ -101,8 +99,7 @@ Partial Public Class frmMain
 		End If
 
 		Dim s As String = chkListSched.Items(selindex).ToString()
-		Dim dt As DateTime = New DateTime()
-		dt = CalendarCtrl.SelectionStart()
+		Dim dt As DateTime = CalendarCtrl.SelectionStart()
 		' Entries are held as "HH:MM text", as built by AddItem, so "09:05 Meeting" gives hour 9,
 		' minute 5 and text "Meeting" from index 6.
 		Dim h As Integer = Int32.Parse(s.Substring(0, 2))
@@ -207,8 +204,7 @@ Partial Public Class frmMain
 
 	'日付の表示
 	Private Sub DisplayDate()
-		Dim dt As DateTime = New DateTime()
-		dt = CalendarCtrl.SelectionStart.Date
+		Dim dt As DateTime = CalendarCtrl.SelectionStart.Date
 		Dim s As String
 		Dim y As Integer
 		Dim m As Integer
