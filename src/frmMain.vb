@@ -251,11 +251,9 @@ Partial Public Class frmMain
 	Private Sub SaveMemoData()
 		Dim FILE_NAME As String = ".\\schedule.dat"
 		Dim Writer As TextWriter
-		Dim temp As String
 
 		Writer = File.CreateText(FILE_NAME)
-		temp = txtMemo.Text
-		Writer.Write(temp)
+		Writer.Write(txtMemo.Text)
 		Writer.Close()
 	End Sub
 
@@ -276,7 +274,7 @@ Partial Public Class frmMain
 				Exit While
 			End If
 			' Every line gets a CRLF appended, including the last one.
-			txtMemo.Text += line.ToString() + vbCrLf
+			txtMemo.Text += line + vbCrLf
 		End While
 
 		reader.Close()
