@@ -3,7 +3,7 @@ Imports System.IO
 
 Partial Public Class frmMain
 
-	Const FILE_NAME As String = ".\\schedule"
+	Const FILE_NAME As String = ".\schedule"
 	Dim curItemDate As DateTime = New DateTime()
 	Dim curItemHour As Integer
 	Dim curItemMin As Integer
@@ -249,7 +249,7 @@ Partial Public Class frmMain
 	End Sub
 
 	Private Sub SaveMemoData()
-		Dim FILE_NAME As String = ".\\schedule.dat"
+		Dim FILE_NAME As String = ".\schedule.dat"
 		Dim Writer As TextWriter
 
 		Writer = File.CreateText(FILE_NAME)
@@ -258,7 +258,7 @@ Partial Public Class frmMain
 	End Sub
 
 	Private Sub LoadMemoData()
-		Dim FILE_NAME As String = ".\\schedule.dat"
+		Dim FILE_NAME As String = ".\schedule.dat"
 		txtMemo.Text = ""
 
 		If File.Exists(FILE_NAME) = False Then
